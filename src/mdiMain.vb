@@ -20,6 +20,8 @@ Public Class mdiMain
         If TypeOf Me.ActiveMdiChild Is Form1 Then
             ActiveForm1 = Me.ActiveMdiChild
         End If
+        ' A GDS screen that closes raises no Deactivate under Mono, so its items come back on here.
+        If Not TypeOf Me.ActiveMdiChild Is frmGDS Then GDSNoUseFunEnable(True)
     End Sub
 
     Private Sub mnuNew_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuNew.Click
