@@ -62,6 +62,36 @@ Public Class GDSTests
         Assert.Equal(ActiveForm1.Wave, ActiveForm1.UndoWave)
     End Sub
 
+    Private Sub SetTimebase(ByVal SecondsPerDivision As String)
+        Dim Scope As New GDSSerialPort With {.PortName = GDSPort}
+        Scope.Connect()
+        Scope.SerialPort1.SendCMD(":TIMebase:SCALe " & SecondsPerDivision)
+        Scope.Close()
+    End Sub
+
+    <Fact>
+    Public Sub CaptureShowsEachTimeAndRateUnitAndAnOverRange()
+        Try
+            SetTimebase("5E-07")
+            ConnectTo(GDSPort)
+            GDSForm.btnCapture.PerformClick()
+            Assert.Equal("500nS", GDSForm.lblDSOPeriod.Text)
+            Assert.Equal("10uS", GDSForm.lblTotalPeriod.Text)
+            Assert.Equal("400.0MSa/s" & vbCrLf & "Over Range" & vbCrLf & "(Max: 200MSa/s)", GDSForm.lblAFGRate.Text)
+            ClickConnect(GDSForm)
+
+            SetTimebase("2")
+            ClickConnect(GDSForm)
+            GDSForm.btnCapture.PerformClick()
+            Assert.Equal("2S", GDSForm.lblDSOPeriod.Text)
+            Assert.Equal("40S", GDSForm.lblTotalPeriod.Text)
+            Assert.Equal("100.0Sa/s", GDSForm.lblAFGRate.Text)
+            ClickConnect(GDSForm)
+        Finally
+            SetTimebase("1E-03")
+        End Try
+    End Sub
+
     <Fact>
     Public Sub ReadWaveReadsTheBlocksPointsAndSampleRate()
         Dim Scope As New GDSSerialPort With {.PortName = GDSPort}
