@@ -30,6 +30,7 @@ Public Class GDSTests
 
     <Fact>
     Public Sub AutoSearchFindsTheScope()
+        ' The search meets the generator's port first and passes over it.
         ConnectTo("AUTO")
         Assert.True(GDSForm.chkConnect.Checked)
         Assert.Equal(GDSPort, GDSForm.cboPort.Text)
