@@ -9,12 +9,13 @@ Public Class MyCanvas
     Private ViewTop As Double = 1
     Private ViewWidth As Double = 1
     Private ViewHeight As Double = 1
-    Private CanvasBack As Color
 
+    ''' <summary>
+    ''' The back colour is taken as the callers give it; DrawGridWave fills the background.
+    ''' </summary>
     Public Sub New(ByVal PixelWidth As Integer, ByVal PixelHeight As Integer, ByVal Back As Color)
         PixWidth = PixelWidth
         PixHeight = PixelHeight
-        CanvasBack = Back
     End Sub
 
     Public Sub SetView(ByVal Left As Double, ByVal Top As Double, ByVal Width As Double, ByVal Height As Double)

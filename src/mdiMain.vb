@@ -13,7 +13,6 @@ Public Class mdiMain
         Dim Editor As New Form1
         Editor.MdiParent = Me
         Editor.Show()
-        ActiveForm1 = Editor
     End Sub
 
     Private Sub mdiMain_MdiChildActivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.MdiChildActivate

@@ -21,7 +21,6 @@ Namespace NationalInstruments.NI4882
         Implements IDisposable
         Private Link As New InstrumentLink
         Private Pending As Task = Task.FromResult(0)
-        Private Timeout As TimeoutValue
 
         Public Property SynchronizeCallbacks() As Boolean
         Public Property LastStatus() As GpibStatusFlags
@@ -35,10 +34,9 @@ Namespace NationalInstruments.NI4882
 
         Public Property IOTimeout() As TimeoutValue
             Get
-                Return Timeout
+                Return CType(Link.Timeout, TimeoutValue)
             End Get
             Set(ByVal value As TimeoutValue)
-                Timeout = value
                 Link.Timeout = CInt(value)
             End Set
         End Property
