@@ -3,7 +3,7 @@ Imports NationalInstruments.NI4882
 
 Public Class NI4882GPIB
     Inherits System.Windows.Forms.Control
-    Declare Function timeGetTime Lib "winmm.dll" Alias "timeGetTime" () As Long
+    Declare Function timeGetTime Lib "winmm.dll" Alias "timeGetTime" () As UInteger
     Declare Function QueryPerformanceCounter Lib "Kernel32" (ByRef X As Long) As Short
     Declare Function QueryPerformanceFrequency Lib "Kernel32" (ByRef X As Long) As Short
     Private PerformFreq As Long
@@ -15,6 +15,7 @@ Public Class NI4882GPIB
     Public BoardNo As Integer = 0
     Private ErrMessage As ErrorMessage
     Private WriteCompleted As Boolean = False
+    Private WriteFailed As Boolean = False
     Private asyncHandle As IAsyncResult
     Private Const DefaultSuffix As String = vbCrLf
 
@@ -61,7 +62,8 @@ Public Class NI4882GPIB
                 Try
                     ' If the constructor fails, the error is only shown and portOpenFlag stays
                     ' False. GetIDN then throws "Port Closed", which reaches the outer handler and
-                    ' is rethrown.
+                    ' is rethrown. A retry first lets go of the device that the failed try opened.
+                    If portOpenFlag Then GpibDevice.Dispose() : portOpenFlag = False
                     GpibDevice = New NationalInstruments.NI4882.Device(BoardNo, PriAddress)
                     ' This 3 second limit applies to every write and read on the device, including
                     ' the identity reply.
@@ -87,7 +89,7 @@ Public Class NI4882GPIB
                 If ((ex.GetType.Name = "UnauthorizedAccessException") And (intCount <= 1)) Then
                     _Continue = True
                 ElseIf ex.GetType.Name = "IOException" Then
-                Else : If portOpenFlag Then GpibDevice.Dispose()
+                Else : If portOpenFlag Then GpibDevice.Dispose() : portOpenFlag = False
                     Throw ex
                 End If
             End Try
@@ -98,14 +100,14 @@ Public Class NI4882GPIB
         If (InStr(IDN, "AFG", CompareMethod.Text) Or InStr(IDN, "FGX", CompareMethod.Text)) Then
             Return True
         Else
-            If portOpenFlag Then GpibDevice.Dispose()
+            If portOpenFlag Then GpibDevice.Dispose() : portOpenFlag = False
             Return False
         End If
     End Function
 
     Public Sub Disconnect()
         Try
-            If portOpenFlag Then GpibDevice.Dispose()
+            If portOpenFlag Then GpibDevice.Dispose() : portOpenFlag = False
         Catch ex As System.Exception
             Throw ex
         End Try
@@ -166,21 +168,21 @@ Public Class NI4882GPIB
     End Function
 
     Public Function SendCMD_Bin_Asynchronous(ByRef CommandString() As Byte) As Boolean
-        GpibDevice.SynchronizeCallbacks = True
-
         Try
             If ((IsOpen)) Then
+                GpibDevice.SynchronizeCallbacks = True
                 Dim row As String = ""
                 WriteCompleted = False
+                WriteFailed = False
 
                 asyncHandle = GpibDevice.BeginWrite(CommandString, AddressOf OnWriteComplete, Nothing)
                 ' Messages are pumped until OnWriteComplete sets WriteCompleted after EndWrite
-                ' succeeds.
-                Do Until WriteCompleted
+                ' succeeds, or WriteFailed when it throws.
+                Do Until WriteCompleted Or WriteFailed
                     Application.DoEvents()
                 Loop
 
-                Return True
+                Return WriteCompleted
             End If
         Catch ex As Exception
             ErrMessage.Message = ErrMessage.Message & ex.Message
@@ -198,6 +200,7 @@ Public Class NI4882GPIB
             WriteCompleted = True
         Catch ex As Exception
             MessageBox.Show(ex.Message)
+            WriteFailed = True
         End Try
     End Sub
 
@@ -205,7 +208,7 @@ Public Class NI4882GPIB
         Dim nCount As Integer
         Try
             ReDim InByte(nCount - 1)
-            InByte = GpibDevice.ReadByteArray(Length)
+            InByte = If(Length > 0, GpibDevice.ReadByteArray(Length), GpibDevice.ReadByteArray())
             If InByte Is Nothing Then Return False
             Return True
         Catch ex As TimeoutException

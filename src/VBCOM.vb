@@ -8,7 +8,7 @@ Public Class VBCOM
 #Region "Global Varibles Define"
     Dim PerformFreq As Int64
     Dim IConnected As Boolean = False
-    Declare Function timeGetTime Lib "winmm.dll" () As Int64
+    Declare Function timeGetTime Lib "winmm.dll" () As UInt32
     Declare Function QueryPerformanceCounter Lib "Kernel32" (ByRef X As Int64) As Short
     Declare Function QueryPerformanceFrequency Lib "Kernel32" (ByRef X As Int64) As Short
     Dim ErrMessage As ErrorMessage

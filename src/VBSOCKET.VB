@@ -7,7 +7,7 @@ Imports System.Threading
 
 Public Class VBSOCKET
     Inherits System.Net.Sockets.TcpClient
-    Declare Function timeGetTime Lib "winmm.dll" Alias "timeGetTime" () As Long
+    Declare Function timeGetTime Lib "winmm.dll" Alias "timeGetTime" () As UInteger
     Declare Function QueryPerformanceCounter Lib "Kernel32" (ByRef X As Long) As Short
     Declare Function QueryPerformanceFrequency Lib "Kernel32" (ByRef X As Long) As Short
     Private PerformFreq As Long

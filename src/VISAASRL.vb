@@ -9,7 +9,7 @@ Public Class VISAASRL
 #Region "Global Varibles Define"
     Dim PerformFreq As Int64
     Dim IConnected As Boolean = False
-    Declare Function timeGetTime Lib "winmm.dll" () As Int64
+    Declare Function timeGetTime Lib "winmm.dll" () As UInt32
     Declare Function QueryPerformanceCounter Lib "Kernel32" (ByRef X As Int64) As Short
     Declare Function QueryPerformanceFrequency Lib "Kernel32" (ByRef X As Int64) As Short
     Dim portOpenFlag As Boolean = False
@@ -77,7 +77,11 @@ Public Class VISAASRL
             Try
                 Try
                     ' A resource that is not serial fails this cast with InvalidCastException,
-                    ' which is handled below.
+                    ' which is handled below. A session left open by an earlier pass is let go first.
+                    If portOpenFlag Then
+                        mbSession.Dispose()
+                        portOpenFlag = False
+                    End If
                     mbSession = CType(ResourceManager.GetLocalManager().Open(PortName), SerialSession)
 
                     ' Sets the default buffer size to 1024
@@ -131,6 +135,7 @@ Public Class VISAASRL
                 Else
                     If portOpenFlag Then
                         mbSession.Dispose()
+                        portOpenFlag = False
                     End If
                     Throw ex   ' Let the caller decide what to do
                 End If
@@ -144,6 +149,7 @@ Public Class VISAASRL
         Else
             If portOpenFlag Then
                 mbSession.Dispose()
+                portOpenFlag = False
             End If
             Return False
         End If
@@ -164,6 +170,7 @@ Public Class VISAASRL
             If portOpenFlag Then
                 ' Dispose of communications
                 mbSession.Dispose()
+                portOpenFlag = False
             End If
         Catch ex As Exception
             Throw ex   ' Let the caller decide what to do
@@ -250,7 +257,7 @@ Public Class VISAASRL
         Dim bytesBeingInput As Integer
         Try
             ReDim InByte(0 To bytesBeingInput - 1)
-            InByte = mbSession.ReadByteArray(Length)
+            InByte = If(Length > 0, mbSession.ReadByteArray(Length), mbSession.ReadByteArray())
             If InByte Is Nothing Then
                 Return False
             Else

@@ -15,7 +15,7 @@ Public Class VISAUSB
 
     Private strPortName As String = "USB0::0x2184::0x0011::00000000::INSTR"
     ' ReDEclarations
-    <Runtime.InteropServices.DllImport("winmm.dll", EntryPoint:="timeGetTime")> Shared Function timeGetTime() As Long
+    <Runtime.InteropServices.DllImport("winmm.dll", EntryPoint:="timeGetTime")> Shared Function timeGetTime() As UInteger
     End Function
     ' High Precision timer declarations
     <Runtime.InteropServices.DllImport("Kernel32")> _
@@ -73,7 +73,9 @@ Public Class VISAUSB
             Flag = False
             Try
                 Try
-                    ' Create a new UsbSession using the default USBTMC raw-USB resource string
+                    ' Create a new UsbSession using the default USBTMC raw-USB resource string, after
+                    ' letting go of one that an earlier pass left open.
+                    If bnisOpen Then mbSession.Dispose()
                     bnisOpen = False
                     ' DirectCast throws InvalidCastException when the resource is not a USB
                     ' session.
@@ -95,8 +97,8 @@ Public Class VISAUSB
                     Cursor.Current = Cursors.Default
                 End Try
                 ' Asserts remote enable and local lockout before the identity query. Disconnect
-                ' later undoes this with go-to-local.
-                mbSession.ControlRen(RenMode.AssertAddressAndLlo)
+                ' later undoes this with go-to-local. When the open failed, GetIDN throws "Port Closed".
+                If bnisOpen Then mbSession.ControlRen(RenMode.AssertAddressAndLlo)
                 Delay(200)
                 Err = GetIDN()
                 Delay(100)
@@ -115,6 +117,7 @@ Public Class VISAUSB
                         If bnisOpen Then
                             mbSession.ControlRen(RenMode.AddressGtl)
                             mbSession.Dispose()
+                            bnisOpen = False
                         End If
                         Throw (ex)
                     End If
@@ -130,6 +133,7 @@ Public Class VISAUSB
             If bnisOpen Then
                 mbSession.ControlRen(RenMode.AddressGtl)
                 mbSession.Dispose()
+                bnisOpen = False
             End If
             Return False
         End If
@@ -142,6 +146,7 @@ Public Class VISAUSB
                 mbSession.ControlRen(RenMode.AddressGtl)
                 Delay(200)
                 mbSession.Dispose()
+                bnisOpen = False
 
 
             End If

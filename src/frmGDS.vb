@@ -58,11 +58,13 @@ Public Class frmGDS
                      EditHeight, GDSWave, BackColor, 20)
         ' The blue frame covers the middle half of the width and the full height. With EditWidth
         ' 4000 it runs from x 1000 to 3000.
-        e.Graphics.DrawRectangle(New Pen(Color.Blue, 2), _
+        Using FramePen As New Pen(Color.Blue, 2)
+            e.Graphics.DrawRectangle(FramePen, _
                                  GDSCanvas.CXtoPix(EditWidth * 0.25), _
                                  GDSCanvas.CYtoPix(EditTop), _
                                  CInt(GDSCanvas.CWtoPix(EditWidth) * 0.5), _
                                  GDSCanvas.CHtoPix(EditHeight))
+        End Using
 
     End Sub
 

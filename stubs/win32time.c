@@ -11,10 +11,10 @@ static int64_t nanoseconds(void)
     return (int64_t)now.tv_sec * 1000000000 + now.tv_nsec;
 }
 
-/* Milliseconds since an arbitrary start. */
-int64_t timeGetTime(void)
+/* Milliseconds since an arbitrary start, as a 32-bit DWORD that wraps. */
+uint32_t timeGetTime(void)
 {
-    return nanoseconds() / 1000000;
+    return (uint32_t)(nanoseconds() / 1000000);
 }
 
 /* The counter ticks in nanoseconds, so its frequency is 10^9 per second. */

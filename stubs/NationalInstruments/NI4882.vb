@@ -55,8 +55,12 @@ Namespace NationalInstruments.NI4882
             Return Link.ReadString(4096)
         End Function
 
+        Public Function ReadByteArray() As Byte()
+            Return Link.Read(4096)
+        End Function
+
         Public Function ReadByteArray(ByVal Count As Integer) As Byte()
-            Return Link.Read(If(Count > 0, Count, 4096))
+            Return Link.Read(Count)
         End Function
 
         ''' <summary>

@@ -93,10 +93,10 @@ Namespace NationalInstruments.VisaNS
         End Function
 
         ''' <summary>
-        ''' Reads Count bytes, fewer when a LF ends the reply first; 0 takes DefaultBufferSize.
+        ''' Reads Count bytes, fewer when a LF ends the reply first.
         ''' </summary>
         Public Function ReadByteArray(ByVal Count As Integer) As Byte()
-            Return Link.Read(If(Count > 0, Count, DefaultBufferSize))
+            Return Link.Read(Count)
         End Function
 
         Public Sub Dispose() Implements IDisposable.Dispose
