@@ -77,7 +77,8 @@ Public Class VISAASRL
             Try
                 Try
                     ' A resource that is not serial fails this cast with InvalidCastException,
-                    ' which is handled below. A session left open by an earlier pass is let go first.
+                    ' which is handled below. A session left open by an earlier pass is let go
+                    ' first.
                     If portOpenFlag Then
                         mbSession.Dispose()
                         portOpenFlag = False

@@ -73,8 +73,8 @@ Public Class VISAUSB
             Flag = False
             Try
                 Try
-                    ' Create a new UsbSession using the default USBTMC raw-USB resource string, after
-                    ' letting go of one that an earlier pass left open.
+                    ' Create a new UsbSession using the default USBTMC raw-USB resource string,
+                    ' after letting go of one that an earlier pass left open.
                     If bnisOpen Then mbSession.Dispose()
                     bnisOpen = False
                     ' DirectCast throws InvalidCastException when the resource is not a USB
@@ -97,7 +97,8 @@ Public Class VISAUSB
                     Cursor.Current = Cursors.Default
                 End Try
                 ' Asserts remote enable and local lockout before the identity query. Disconnect
-                ' later undoes this with go-to-local. When the open failed, GetIDN throws "Port Closed".
+                ' later undoes this with go-to-local. When the open failed, GetIDN throws "Port
+                ' Closed".
                 If bnisOpen Then mbSession.ControlRen(RenMode.AssertAddressAndLlo)
                 Delay(200)
                 Err = GetIDN()

@@ -45,22 +45,16 @@ Module Helpers
     End Sub
 
     ''' <summary>
-    ''' Runs Connect against an instrument on loopback that answers each write with Identity, in place
-    ''' of the generator that NI_INSTRUMENT_ADDRESS names.
+    ''' Runs Connect against an instrument on loopback that answers each write with Identity, in
+    ''' place of the generator that NI_INSTRUMENT_ADDRESS names.
     ''' </summary>
     Public Function ConnectToAnotherInstrument(ByVal Identity As String, ByVal Connect As Func(Of Boolean)) As Boolean
         Dim Generator As String = Environment.GetEnvironmentVariable("NI_INSTRUMENT_ADDRESS")
         Dim Listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
         Listener.Start()
-        Listener.AcceptTcpClientAsync().ContinueWith(Sub(Accepted)
-                                                         Dim Link As Net.Sockets.NetworkStream = Accepted.Result.GetStream()
-                                                         Dim Received(255) As Byte
-                                                         Dim Reply() As Byte = Text.Encoding.ASCII.GetBytes(Identity & vbCrLf)
-                                                         Do While Link.Read(Received, 0, Received.Length) > 0
-                                                             Link.Write(Reply, 0, Reply.Length)
-                                                         Loop
-                                                     End Sub)
-        Environment.SetEnvironmentVariable("NI_INSTRUMENT_ADDRESS", "127.0.0.1:" & CType(Listener.LocalEndpoint, Net.IPEndPoint).Port)
+        Listener.AcceptTcpClientAsync().ContinueWith(Sub(Accepted) Answer(Accepted.Result.GetStream(), Identity))
+        Environment.SetEnvironmentVariable("NI_INSTRUMENT_ADDRESS",
+                                           "127.0.0.1:" & CType(Listener.LocalEndpoint, Net.IPEndPoint).Port)
         Try
             Return Connect()
         Finally
@@ -68,6 +62,14 @@ Module Helpers
             Listener.Stop()
         End Try
     End Function
+
+    Private Sub Answer(ByVal Link As IO.Stream, ByVal Identity As String)
+        Dim Received(255) As Byte
+        Dim Reply() As Byte = Text.Encoding.ASCII.GetBytes(Identity & vbCrLf)
+        Do While Link.Read(Received, 0, Received.Length) > 0
+            Link.Write(Reply, 0, Reply.Length)
+        Loop
+    End Sub
 
     ''' <summary>
     ''' Runs Action; a window of type Modal that it opens is closed, and its text and that of its
