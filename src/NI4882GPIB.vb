@@ -63,7 +63,7 @@ Public Class NI4882GPIB
                     ' If the constructor fails, the error is only shown and portOpenFlag stays
                     ' False. GetIDN then throws "Port Closed", which reaches the outer handler and
                     ' is rethrown. A retry first lets go of the device that the failed try opened.
-                    If portOpenFlag Then GpibDevice.Dispose() : portOpenFlag = False
+                    Disconnect()
                     GpibDevice = New NationalInstruments.NI4882.Device(BoardNo, PriAddress)
                     ' This 3 second limit applies to every write and read on the device, including
                     ' the identity reply.

@@ -79,10 +79,7 @@ Public Class VISAASRL
                     ' A resource that is not serial fails this cast with InvalidCastException,
                     ' which is handled below. A session left open by an earlier pass is let go
                     ' first.
-                    If portOpenFlag Then
-                        mbSession.Dispose()
-                        portOpenFlag = False
-                    End If
+                    Disconnect()
                     mbSession = CType(ResourceManager.GetLocalManager().Open(PortName), SerialSession)
 
                     ' Sets the default buffer size to 1024
