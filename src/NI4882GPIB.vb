@@ -43,16 +43,10 @@ Public Class NI4882GPIB
     End Property
 
     Public Function Connect() As Boolean
-        Dim LSPort As String
-        Dim LSPortInit As String
         Dim intCount As Integer
-        Dim ErrMsg As String
         Dim IDN As String
-        LSPort = ""
-        LSPortInit = ""
         intCount = 0
         Dim _Continue As Boolean = False
-        Dim savTimeout As Single
         IDN = ""
 
         Do
@@ -116,7 +110,6 @@ Public Class NI4882GPIB
     Public Sub Delay(ByVal Delay_mS As Long)
         Try
             Dim T1 As Long, T2 As Long, DelayTime As Long
-            Dim cnt As Integer
             QueryPerformanceFrequency(PerformFreq)
             QueryPerformanceCounter(T1)
             Do While DelayTime < Delay_mS
@@ -171,7 +164,6 @@ Public Class NI4882GPIB
         Try
             If ((IsOpen)) Then
                 GpibDevice.SynchronizeCallbacks = True
-                Dim row As String = ""
                 WriteCompleted = False
                 WriteFailed = False
 
@@ -193,10 +185,6 @@ Public Class NI4882GPIB
     Private Sub OnWriteComplete(ByVal result As IAsyncResult)
         Try
             GpibDevice.EndWrite(result)
-
-            Dim status As String = CType(GpibDevice.LastStatus, System.Enum).ToString()
-            Dim itemIndex As String = CType(result.AsyncState, Integer).ToString()
-
             WriteCompleted = True
         Catch ex As Exception
             MessageBox.Show(ex.Message)
@@ -221,9 +209,7 @@ Public Class NI4882GPIB
     End Function
 
     Public Function ReadIncomBytes(ByRef InByte() As Byte) As Boolean
-        Dim tRead As Boolean = False
-        tRead = ReadByBytes(InByte)
-        Return tRead
+        Return ReadByBytes(InByte)
     End Function
 
     Public Function ReadIncomBytes(ByRef inString As String) As Boolean
@@ -245,8 +231,6 @@ Public Class NI4882GPIB
     Public Function SendQuery(ByVal Command As String, ByRef inString As String) As Boolean
         SendQuery = False
         Dim rdString As String
-        Dim returnFlag As Boolean = False
-        Dim RcvLength As Integer
         rdString = ""
         Try
             ' The two-character texts "\n" and "\r" become real LF and CR, so "*IDN?\n" goes out
@@ -272,7 +256,7 @@ Public Class NI4882GPIB
         If Not portOpenFlag Then
             Throw New Exception("Port Closed")
         End If
-        Dim Status As Boolean = SendQuery("*IDN?\n", GetIDN)
+        SendQuery("*IDN?\n", GetIDN)
     End Function
     '*****************************************************************
     Private Function ReplaceCommonEscapeSequences(ByVal s As String) As String

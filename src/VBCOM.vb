@@ -26,11 +26,6 @@ Public Class VBCOM
     ''' </summary>
     Public Function Connect() As Boolean
         Dim TryTimeCounter As Integer
-        Dim Inbyte() As Byte
-        Dim instring As String
-        Dim exsit As Boolean
-        Dim ErrorString As String = ""
-        instring = ""
         TryTimeCounter = 0
         Dim needtoTryAgain As Boolean = False
         Dim idn As String
@@ -313,10 +308,9 @@ Public Class VBCOM
             Throw New Exception("Serialport Closed")
         End If
 
-        Dim stat As Boolean
         ' SendCMD adds CR LF to the command, and the reply is read until CR, so the returned text
         ' can still contain line-ending characters.
-        stat = SendQuery("*IDN?", ID)
+        SendQuery("*IDN?", ID)
 
         GetIDN = ID
     End Function

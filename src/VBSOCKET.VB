@@ -25,7 +25,6 @@ Public Class VBSOCKET
         End Set
     End Property
     Public Function ConnectDevice() As Boolean
-        Dim intCount As Integer = 0
         Dim IDN As String = ""
         Do
             Try
@@ -39,7 +38,6 @@ Public Class VBSOCKET
                 End If
                 Exit Do
             Catch ex As Exception
-                intCount += 1
                 Throw ex
             End Try
         Loop
@@ -67,7 +65,6 @@ Public Class VBSOCKET
     Public Sub Delay(ByVal Delay_mS As Long)
         Try
             Dim T1 As Long, T2 As Long, DelayTime As Long
-            Dim cnt As Integer
             QueryPerformanceFrequency(PerformFreq)
             QueryPerformanceCounter(T1)
             Do While DelayTime < Delay_mS
@@ -118,7 +115,6 @@ Public Class VBSOCKET
 
     Public Function SendCMD(ByVal CommandString As String, Optional ByVal Suffix As String = vbCrLf) As Boolean
         Dim sendBuffer As Byte()
-        Dim msLng As Long
         Try
             If ((Connected)) Then
                 Try
@@ -161,7 +157,7 @@ Public Class VBSOCKET
             If nCount > 0 Then
                 ReDim InByte(nCount - 1)
                 Dim stream As NetworkStream = Me.GetStream
-                Dim Length As Integer = stream.Read(InByte, 0, InByte.Length)
+                stream.Read(InByte, 0, InByte.Length)
                 Return True
             End If
             Return False
@@ -172,13 +168,10 @@ Public Class VBSOCKET
     End Function
 
     Public Function ReadIncomBytes(ByRef InByte() As Byte) As Boolean
-        Dim tRead As Boolean = False
-        tRead = ReadByBytes(InByte)
-        Return tRead
+        Return ReadByBytes(InByte)
     End Function
 
     Public Function ReadIncomBytes(ByRef inString As String) As Boolean
-        Dim buffer As Byte()
         Dim recBuffer(1024) As Byte
         Dim Length As Integer
         Try
@@ -196,9 +189,6 @@ Public Class VBSOCKET
 
     Public Function SendQuery(ByVal Command As String, ByRef inbyte() As Byte, Optional ByVal Delay_mS As Long = 50, Optional ByVal BytesMustRecieve As Integer = 0, Optional ByVal TimeOut_S As Integer = 1) As Boolean
         SendQuery = False
-        Dim rdString As String
-        Dim returnFlag As Boolean = False
-        Dim RcvLength As Integer
         Dim timeStamp As Long
 
         TimeOut_S = TimeOut_S * 1000
@@ -206,7 +196,7 @@ Public Class VBSOCKET
 
         If SendCMD(ReplaceCommonEscapeSequences(Command)) Then
             Delay(Delay_mS)
-            RcvLength = Me.GetStream.Read(inbyte, 0, inbyte.Length)
+            Me.GetStream.Read(inbyte, 0, inbyte.Length)
             Return True
         Else
             Return False
@@ -216,8 +206,6 @@ Public Class VBSOCKET
     Public Function SendQuery(ByVal Command As String, ByRef inString As String, Optional Delay_mS As Long = 50, Optional ByVal EOFChar As Char = ControlChars.Cr, Optional ByVal TimeOut_S As Integer = 1) As Boolean
         SendQuery = False
         Dim recBuffer() As Byte
-        Dim Length As Integer
-        Dim returnFlag As Boolean = False
         Dim rdString As String
         Dim RcvLength As Integer
         ReDim recBuffer(1024)
@@ -249,7 +237,7 @@ Public Class VBSOCKET
         If Me.Connected = False Then
             Throw New Exception("Socket Connect Failed")
         End If
-        Dim Status As Boolean = SendQuery("*IDN?\n", GetIDN)
+        SendQuery("*IDN?\n", GetIDN)
     End Function
     '*****************************************************************
     Private Function ReplaceCommonEscapeSequences(ByVal s As String) As String

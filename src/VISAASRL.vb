@@ -63,11 +63,6 @@ Public Class VISAASRL
     ''' </summary>
     Public Function Connect() As Boolean
         Dim TryTimeCounter As Integer
-        Dim Inbyte() As Byte
-        Dim instring As String
-        Dim exsit As Boolean
-        Dim ErrorString As String = ""
-        instring = ""
         TryTimeCounter = 0
         Dim needtoTryAgain As Boolean = False
         Dim idn As String
@@ -306,7 +301,6 @@ Public Class VISAASRL
 
         Dim status As Boolean = False
         Dim result As String
-        Dim ReadCompleted As Boolean = False
         result = ""
         Try
 
@@ -340,10 +334,9 @@ Public Class VISAASRL
             Throw New Exception("Port Closed")
         End If
 
-        Dim stat As Boolean
         ' In VB, "\n" is a backslash followed by n. ReplaceCommonEscapeSequences turns it into the
         ' LF that ends the query.
-        stat = SendQuery("*IDN?\n", ID)
+        SendQuery("*IDN?\n", ID)
 
         GetIDN = ID
     End Function

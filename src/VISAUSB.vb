@@ -185,11 +185,6 @@ Public Class VISAUSB
 
     'Sends and ASCII string command.
     Public Function SendCMD(ByVal CommandString As String, Optional ByVal Suffix As String = DefaultSuffix) As Boolean
-        Dim Cmd_Size As Integer
-        Dim outByte() As Byte
-
-        Cmd_Size = Len(CommandString)
-        ReDim outByte(Cmd_Size + 1)
         Try
             ' When the session is closed, nothing is sent and the function returns False.
             If IsOpen Then
@@ -273,8 +268,6 @@ Public Class VISAUSB
                 Optional ByVal Delay_mS As Long = 10, Optional ByVal EOFChar As Char = Chr(13), _
                  Optional ByVal TimeOut_S As Integer = 1) As Boolean
         SendQuery = False
-        Dim Flag As Boolean
-        Flag = False
         Dim inbuffer As String
         inbuffer = ""
 
@@ -311,7 +304,7 @@ Public Class VISAUSB
             Throw (New Exception("Port Closed"))
         Else
             Dim R As String = ""
-            Dim res As Boolean = SendQuery("*IDN?", R)
+            SendQuery("*IDN?", R)
             Return R
 
         End If
