@@ -61,16 +61,14 @@ Public Class VISAUSB
 #Region "GPIB functions"
     'Opens the device using visa
     Public Function Connect() As Boolean
-        Dim Err As String
         Dim IDN As String
         Dim ErrCnt As Integer
-        Dim Flag As Boolean
+        Dim needtoTryAgain As Boolean
         IDN = ""
-        Err = ""
         ErrCnt = 0
-        Flag = False
+        needtoTryAgain = False
         Do
-            Flag = False
+            needtoTryAgain = False
             Try
                 Try
                     ' Create a new UsbSession using the default USBTMC raw-USB resource string,
@@ -101,14 +99,14 @@ Public Class VISAUSB
                 ' Closed".
                 If bnisOpen Then mbSession.ControlRen(RenMode.AssertAddressAndLlo)
                 Delay(200)
-                Err = GetIDN()
+                IDN = GetIDN()
                 Delay(100)
             Catch ex As Exception
                 ErrCnt += 1
                 ' Retries only once on UnauthorizedAccessException, because ErrCnt is already 1 on
                 ' the first failure.
                 If ex.GetType().Name = "UnauthorizedAccessException" = True And ErrCnt <= 1 Then
-                    Flag = True
+                    needtoTryAgain = True
                 Else
                     ' An IOException leaves the loop with an empty identity reply, so Connect
                     ' closes any open session and returns False.
@@ -125,10 +123,10 @@ Public Class VISAUSB
                 End If
             End Try
 
-        Loop While Flag = True
+        Loop While needtoTryAgain = True
         ' The connection is kept only if the identity reply contains "AFG", matched
         ' case-insensitively.
-        If InStr(Err, "AFG", CompareMethod.Text) Then
+        If InStr(IDN, "AFG", CompareMethod.Text) Then
             Return True
         Else
             If bnisOpen Then
