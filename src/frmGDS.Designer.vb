@@ -25,7 +25,7 @@ Partial Class frmGDS
         Me.picWave = New System.Windows.Forms.PictureBox()
         Me.btnCapture = New System.Windows.Forms.Button()
         Me.btnInsert = New System.Windows.Forms.Button()
-        Me.Button4 = New System.Windows.Forms.Button()
+        Me.btnClose = New System.Windows.Forms.Button()
         Me.chkConnect = New System.Windows.Forms.CheckBox()
         Me.cboChannel = New System.Windows.Forms.ComboBox()
         Me.Label1 = New System.Windows.Forms.Label()
@@ -73,15 +73,15 @@ Partial Class frmGDS
         Me.btnInsert.Text = "Insert"
         Me.btnInsert.UseVisualStyleBackColor = True
         '
-        'Button4
+        'btnClose
         '
-        Me.Button4.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.Button4.Location = New System.Drawing.Point(553, 426)
-        Me.Button4.Name = "Button4"
-        Me.Button4.Size = New System.Drawing.Size(158, 44)
-        Me.Button4.TabIndex = 9
-        Me.Button4.Text = "Close"
-        Me.Button4.UseVisualStyleBackColor = True
+        Me.btnClose.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.btnClose.Location = New System.Drawing.Point(553, 426)
+        Me.btnClose.Name = "btnClose"
+        Me.btnClose.Size = New System.Drawing.Size(158, 44)
+        Me.btnClose.TabIndex = 9
+        Me.btnClose.Text = "Close"
+        Me.btnClose.UseVisualStyleBackColor = True
         '
         'chkConnect
         '
@@ -237,7 +237,7 @@ Partial Class frmGDS
         Me.Controls.Add(Me.Label1)
         Me.Controls.Add(Me.cboChannel)
         Me.Controls.Add(Me.chkConnect)
-        Me.Controls.Add(Me.Button4)
+        Me.Controls.Add(Me.btnClose)
         Me.Controls.Add(Me.btnInsert)
         Me.Controls.Add(Me.btnCapture)
         Me.Controls.Add(Me.picWave)
@@ -251,7 +251,7 @@ Partial Class frmGDS
     Friend WithEvents picWave As System.Windows.Forms.PictureBox
     Friend WithEvents btnCapture As System.Windows.Forms.Button
     Friend WithEvents btnInsert As System.Windows.Forms.Button
-    Friend WithEvents Button4 As System.Windows.Forms.Button
+    Friend WithEvents btnClose As System.Windows.Forms.Button
     Friend WithEvents chkConnect As System.Windows.Forms.CheckBox
     Friend WithEvents cboChannel As System.Windows.Forms.ComboBox
     Friend WithEvents Label1 As System.Windows.Forms.Label

@@ -137,8 +137,8 @@ Public Class frmGDS
 
     End Sub
 
-    Private Sub Button4_Click(ByVal sender As System.Object, _
-                              ByVal e As System.EventArgs) Handles Button4.Click
+    Private Sub btnClose_Click(ByVal sender As System.Object, _
+                               ByVal e As System.EventArgs) Handles btnClose.Click
 
         '   Exit this screen
         Me.Close()
@@ -283,15 +283,13 @@ Public Class frmGDS
         Dim index As Integer            'The index of the captured points
         Dim DSOPeriod As Double         'The sampling period of the oscilloscope
         Dim TotalPeriod As Double       'The total period of the captured waveform
-        Dim SampleRate As Double        'The AFG sample rate
+        Dim AFGSampleRate As Double     'The AFG sample rate
         Dim nGetPoints As Integer       'The number of captured points
         ' Capture does nothing until a port has answered with a GDS model name.
         If Not GDSFound Then Exit Sub
         Try
             Me.Cursor = Cursors.WaitCursor
-            ' Me. is required because the local SampleRate declared above hides the field of the
-            ' same name.
-            GDS.ReadWave(WaveInt, Me.SampleRate, Channel)
+            GDS.ReadWave(WaveInt, SampleRate, Channel)
 
             '   Test to see if we have something in the waveinteger
             If Not WaveInt Is Nothing AndAlso UBound(WaveInt) > 0 Then
@@ -345,19 +343,19 @@ Public Class frmGDS
                 ' Uses Length, one more than the UBound used for EditWidth. For example, 4000
                 ' points over 20 ms gives 200,000 Sa/s, shown as 200 KSa/s. If TotalPeriod is 0,
                 ' the Double division gives Infinity, which lands in the Over Range case.
-                SampleRate = nGetPoints / TotalPeriod
-                Select Case SampleRate
+                AFGSampleRate = nGetPoints / TotalPeriod
+                Select Case AFGSampleRate
                     ' An over-range rate is still displayed, and Insert is still enabled below.
                     Case Is > 200000000
-                        lblAFGRate.Text = Format(SampleRate / 1000000, "#,##0.0#####") & "MSa/s" & vbCrLf & _
+                        lblAFGRate.Text = Format(AFGSampleRate / 1000000, "#,##0.0#####") & "MSa/s" & vbCrLf & _
                                           "Over Range" & vbCrLf & _
                                           "(Max: 200MSa/s)"
                     Case Is >= 1000000
-                        lblAFGRate.Text = Format(SampleRate / 1000000, "#,##0.0#####") & "MSa/s"
+                        lblAFGRate.Text = Format(AFGSampleRate / 1000000, "#,##0.0#####") & "MSa/s"
                     Case Is >= 1000
-                        lblAFGRate.Text = Format(SampleRate / 1000, "#,##0.0#####") & "KSa/s"
+                        lblAFGRate.Text = Format(AFGSampleRate / 1000, "#,##0.0#####") & "KSa/s"
                     Case Else
-                        lblAFGRate.Text = Format(SampleRate, "#,##0.0#####") & "Sa/s"
+                        lblAFGRate.Text = Format(AFGSampleRate, "#,##0.0#####") & "Sa/s"
                 End Select
                 lblGetPts.Text = Format(nGetPoints, "#,##0")
                 btnInsert.Enabled = True
