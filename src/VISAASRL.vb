@@ -345,13 +345,13 @@ Public Class VISAASRL
     ''' 1).
     ''' </summary>
     Private Function ReplaceCommonEscapeSequences(ByVal s As String) As String
-        Return s.Replace("\n", ChrW(10)).Replace("\r", ChrW(13))
+        Return s.Replace("\n", vbLf).Replace("\r", vbCr)
     End Function
     ''' <summary>
     ''' This is the reverse of ReplaceCommonEscapeSequences: LF and CR become visible \n and \r.
     ''' </summary>
     Private Function InsertCommonEscapeSequences(ByVal s As String) As String
-        Return (s.Replace(ChrW(10), "\n").Replace(ChrW(13), "\r"))
+        Return (s.Replace(vbLf, "\n").Replace(vbCr, "\r"))
     End Function
 #End Region
 End Class

@@ -40,7 +40,7 @@ Public Class VISAUSB
     ''' <summary>
     ''' A carriage return is appended to every text command unless another suffix is given.
     ''' </summary>
-    Const DefaultSuffix As String = Chr(13)
+    Const DefaultSuffix As String = vbCr
 
 #Region "class property"
     Public ReadOnly Property IsOpen() As Boolean
@@ -263,7 +263,7 @@ Public Class VISAUSB
 
     'Sends Query to device a returns the response if any.
     Public Function SendQuery(ByVal Command As String, ByRef inString As String, _
-                Optional ByVal Delay_mS As Long = 10, Optional ByVal EOFChar As Char = Chr(13), _
+                Optional ByVal Delay_mS As Long = 10, Optional ByVal EOFChar As Char = ControlChars.Cr, _
                  Optional ByVal TimeOut_S As Integer = 1) As Boolean
         SendQuery = False
         Dim inbuffer As String
