@@ -128,7 +128,7 @@ Public Class NI4882GPIB
 
     Public Function SendCMD(ByVal CommandString As String, Optional ByVal Suffix As String = vbCrLf) As Boolean
         Try
-            If ((IsOpen)) Then
+            If IsOpen Then
                 GpibDevice.Write(CommandString & Suffix)
                 Return True
             End If
@@ -144,7 +144,7 @@ Public Class NI4882GPIB
 
     Public Function SendCMD_Bin(ByRef CommandString() As Byte) As Boolean
         Try
-            If ((IsOpen)) Then
+            If IsOpen Then
                 GpibDevice.Write(CommandString)
                 ' Waiting for IOComplete makes the call return only after the whole binary block
                 ' has gone out.
@@ -162,7 +162,7 @@ Public Class NI4882GPIB
 
     Public Function SendCMD_Bin_Asynchronous(ByRef CommandString() As Byte) As Boolean
         Try
-            If ((IsOpen)) Then
+            If IsOpen Then
                 GpibDevice.SynchronizeCallbacks = True
                 WriteCompleted = False
                 WriteFailed = False

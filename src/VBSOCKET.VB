@@ -116,7 +116,7 @@ Public Class VBSOCKET
     Public Function SendCMD(ByVal CommandString As String, Optional ByVal Suffix As String = vbCrLf) As Boolean
         Dim sendBuffer As Byte()
         Try
-            If ((Connected)) Then
+            If Connected Then
                 Try
                     Dim stream As NetworkStream = Me.GetStream
                     sendBuffer = System.Text.Encoding.Default.GetBytes(CommandString & Suffix)
@@ -134,7 +134,7 @@ Public Class VBSOCKET
 
     Public Function SendCMD_Bin(ByRef CommandString() As Byte) As Boolean
         Try
-            If ((Connected)) Then
+            If Connected Then
                 Try
                     Dim stream As NetworkStream = Me.GetStream
                     stream.Write(CommandString, 0, CommandString.Length)

@@ -103,7 +103,7 @@ Public Class frmGDS
             ReDim Preserve SerialPorts(PortCount - 1)
             For portIndex = 0 To PortCount - 1
                 SerialPorts(portIndex) = My.Computer.Ports.SerialPortNames(portIndex)
-                cboPort.Items.Add(My.Computer.Ports.SerialPortNames((portIndex)))
+                cboPort.Items.Add(My.Computer.Ports.SerialPortNames(portIndex))
 
                 '   Read in the name of last serial port
                 If (cboPort.Items(portIndex) = _
